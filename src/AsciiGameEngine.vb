@@ -62,6 +62,31 @@ Public Class Obj
             Return ""
         End Get
     End Property
+    ''' <summary>
+    ''' Moves the object to (X, Y). A target cell holding anything but the background raises
+    ''' Collision, and the object goes on only if ContinueMove is True. The cell it leaves gets
+    ''' back what stood there before; the first Move only places the object.
+    ''' </summary>
+    Public Sub Move(ByVal X As Integer, ByVal Y As Integer)
+        Dim CollisionChar As Char = Me(X, Y)
+        If CollisionChar <> Nothing Then
+            RaiseEvent Collision(X, Y, CollisionChar, Me)
+            If ContinueMove = False Then Exit Sub
+        End If
+        If LastC <> Nothing Then
+            M(Me.X, Me.Y) = LastC
+            M.XYColor(Me.X, Me.Y) = LastCc
+            M.XYBColor(Me.X, Me.Y) = LastCb
+        End If
+        LastC = M(X, Y)
+        LastCc = M.XYColor(X, Y)
+        LastCb = M.XYBColor(X, Y)
+        M(X, Y) = C
+        M.XYColor(X, Y) = Color
+        M.XYBColor(X, Y) = BColor
+        Me.X = X
+        Me.Y = Y
+    End Sub
 End Class
 Public Class EasyMove
     Dim O As Obj

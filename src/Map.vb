@@ -364,6 +364,20 @@ Partial Public Class Map
         Console.CursorVisible = True
     End Sub
     ''' <summary>
+    ''' Sets the one cell (X, Y) through the cell properties, so change events are raised, a veto
+    ''' holds and a cell off the map changes nothing. With JTurn ("just turn") only the
+    ''' visibility and the light are set; glyph and colours stay as they are.
+    ''' </summary>
+    Public Sub Point(ByVal X As Integer, ByVal Y As Integer, ByVal G As Char, ByVal C As ConsoleColor, ByVal BC As ConsoleColor, ByVal Visible As Boolean, Optional ByVal Light As LightIntensity = LightIntensity.Med, Optional ByVal JTurn As Boolean = False)
+        If JTurn = False Then
+            Me.XY(X, Y) = G
+            Me.XYColor(X, Y) = C
+            Me.XYBColor(X, Y) = BC
+        End If
+        Me.XYVisible(X, Y) = Visible
+        Me.XYLight(X, Y) = Light
+    End Sub
+    ''' <summary>
     ''' Plots Lenght cells from (X, Y), the start cell included, stepping one cell per step in
     ''' Direction. For example, Lenght 3 with UpLeft from (5, 5) touches (5,5), (4,4) and (3,3).
     ''' A Lenght of 0 or less plots nothing.
