@@ -258,16 +258,16 @@ Partial Public Class Map
         Dim Y As Integer
         Dim Rstn As String
 
-        For X = 0 To Me.MaxX
-            For Y = 0 To Me.MaxY
+        For Y = 0 To Me.MaxY
+            For X = 0 To Me.MaxX
                 If Me.XYVisible(X, Y) = True Then
                     Rstn += CStr(Me.XY(X, Y))
                 Else
                     Rstn += CStr(Me.InvisibleChar)
                 End If
-            Next Y
+            Next X
             Rstn += vbCrLf
-        Next X
+        Next Y
 
         Return Rstn
     End Function
@@ -295,8 +295,8 @@ Partial Public Class Map
                     Case LightIntensity.Low
                         If Me.XYVisible(X, Y) = True Then
                             ' Each bright colour maps to its dark counterpart, and White maps
-                            ' to Gray. Colours not listed here, DarkGray among them, write
-                            ' nothing, so the console keeps whatever that cell showed before.
+                            ' to Gray. Colours not listed here, DarkGray among them, have no
+                            ' darker one and are written in their own colours.
                             Select Case Me.XYColor(X, Y)
                                 Case ConsoleColor.Blue
                                     Console.ForegroundColor = ConsoleColor.DarkBlue
@@ -330,7 +330,10 @@ Partial Public Class Map
                                     Console.ForegroundColor = ConsoleColor.DarkYellow
                                     Console.BackgroundColor = Me.XYBColor(X, Y)
                                     Console.Write(Me.XY(X, Y))
-                                Case ConsoleColor.DarkGray
+                                Case Else
+                                    Console.ForegroundColor = Me.XYColor(X, Y)
+                                    Console.BackgroundColor = Me.XYBColor(X, Y)
+                                    Console.Write(Me.XY(X, Y))
                             End Select
                         Else
                             ' Hidden cells show InvisibleChar in the map's background colours
@@ -466,7 +469,7 @@ Partial Public Class Map
                 Line(X - (Sides - 1), Y + (Sides - 1), G, Sides + Sides - 1, Directions.Right, C, BC, Visible, Light, JTurn)
 
                 For N = 1 To Sides
-                    Triangle(X, Y + N, FillChar, Directions.Up, Sides - N, FillColor, FillBColor, Visible, Light, JTurn)
+                    Triangle(X, Y + N, FillChar, Direction, Sides - N - 1, FillColor, FillBColor, Visible, Light, JTurn)
                 Next N
 
             Case Directions.Left
@@ -475,7 +478,7 @@ Partial Public Class Map
                 Line(X - (Sides - 1), Y + (Sides - 1), G, Sides + Sides - 1, Directions.Up, C, BC, Visible, Light, JTurn)
 
                 For N = 1 To Sides
-                    Triangle(X - N, Y, FillChar, Directions.Up, Sides - N, FillColor, FillBColor, Visible, Light, JTurn)
+                    Triangle(X - N, Y, FillChar, Direction, Sides - N - 1, FillColor, FillBColor, Visible, Light, JTurn)
                 Next N
 
             Case Directions.Right
@@ -484,7 +487,7 @@ Partial Public Class Map
                 Line(X + (Sides - 1), Y + (Sides - 1), G, Sides + Sides - 1, Directions.Up, C, BC, Visible, Light, JTurn)
 
                 For N = 1 To Sides
-                    Triangle(X + N, Y, FillChar, Directions.Up, Sides - N, FillColor, FillBColor, Visible, Light, JTurn)
+                    Triangle(X + N, Y, FillChar, Direction, Sides - N - 1, FillColor, FillBColor, Visible, Light, JTurn)
                 Next N
             Case Directions.Up
                 Line(X, Y, G, Sides, Directions.UpLeft, C, BC, Visible, Light, JTurn)
@@ -492,7 +495,7 @@ Partial Public Class Map
                 Line(X - (Sides - 1), Y - (Sides - 1), G, Sides + Sides - 1, Directions.Right, C, BC, Visible, Light, JTurn)
 
                 For N = 1 To Sides
-                    Triangle(X, Y - N, FillChar, Directions.Up, Sides - N, FillColor, FillBColor, Visible, Light, JTurn)
+                    Triangle(X, Y - N, FillChar, Direction, Sides - N - 1, FillColor, FillBColor, Visible, Light, JTurn)
                 Next N
         End Select
     End Sub
