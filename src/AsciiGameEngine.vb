@@ -235,9 +235,9 @@ Public Class Functions
         ' to 6.
         NextN = R.Next(Min, Max)
         ' With Check set, the draw repeats until it differs from the value this instance returned
-        ' last time.
+        ' last time, unless the range holds a single value.
         If Check Then
-            While NextN = LaterN
+            While NextN = LaterN AndAlso Max - Min > 1
                 NextN = R.Next(Min, Max)
             End While
         End If

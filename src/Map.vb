@@ -201,6 +201,7 @@ Partial Public Class Map
         _MBackUp.Add(_BckBackColor)
 
         _MBackUp.Add(_InvisibleChar)
+        _MBackUp.Add(_XYLight.Clone())
     End Sub
     ''' <summary>
     ''' MapBackup must have run first; on an empty list, reading index 0 throws. Values are put
@@ -208,10 +209,11 @@ Partial Public Class Map
     ''' </summary>
     Public Sub Restore()
 
-        _XY = CType(_MBackUp(0), Char(,))
-        _XYColor = CType(_MBackUp(1), ConsoleColor(,))
-        _XYBColor = CType(_MBackUp(2), ConsoleColor(,))
-        _XYVisible = CType(_MBackUp(3), Boolean(,))
+        ' Copies are put back, so edits after a Restore leave the backup as it was.
+        _XY = CType(_MBackUp(0), Char(,)).Clone()
+        _XYColor = CType(_MBackUp(1), ConsoleColor(,)).Clone()
+        _XYBColor = CType(_MBackUp(2), ConsoleColor(,)).Clone()
+        _XYVisible = CType(_MBackUp(3), Boolean(,)).Clone()
 
         _BckChar = CType(_MBackUp(4), Char)
         ' The colour comes back boxed as ConsoleColor and is converted through Integer before
@@ -220,6 +222,7 @@ Partial Public Class Map
         _BckBackColor = CType(CInt(_MBackUp(6)), ConsoleColor)
 
         _InvisibleChar = CType(_MBackUp(7), Char)
+        _XYLight = CType(_MBackUp(8), LightIntensity(,)).Clone()
     End Sub
     Public Sub New(ByVal MxX As Integer, ByVal MxY As Integer, ByVal BChar As Char, ByVal BCharColor As ConsoleColor, ByVal BCharBColor As ConsoleColor, ByVal IC As Char)
         Dim X As Integer

@@ -87,6 +87,9 @@ Public Class MapTests
         Assert.Equal("b.......", Rows(M)(0).Substring(0, 8))
         Assert.Equal(ConsoleColor.Gray, M.XYColor(0, 0))
         Assert.Equal({"."c, "?"c}, {M.BckChar, M.InvisibleChar})
+        M(0, 0) = "d"c
+        M.Restore()
+        Assert.Equal("b"c, M(0, 0))
     End Sub
 
     <Fact>
