@@ -153,7 +153,7 @@ Public Class EasyMove
 End Class
 Public Class Functions
     Dim NextN As Integer
-    Dim LaterN As Integer
+    Dim LastN As Integer
     Public Function SplitString(ByVal S As String) As Char()
         ' An empty S gives an empty array, because the bounds 0 To -1 hold no elements.
         Dim A(0 To Len(S) - 1) As Char
@@ -237,11 +237,11 @@ Public Class Functions
         ' With Check set, the draw repeats until it differs from the value this instance returned
         ' last time, unless the range holds a single value.
         If Check Then
-            While NextN = LaterN AndAlso Max - Min > 1
+            While NextN = LastN AndAlso Max - Min > 1
                 NextN = R.Next(Min, Max)
             End While
         End If
-        LaterN = NextN
+        LastN = NextN
         Return NextN
     End Function
 End Class

@@ -259,20 +259,20 @@ Partial Public Class Map
     Public Function DrawStrng() As String
         Dim X As Integer
         Dim Y As Integer
-        Dim Rstn As String
+        Dim Result As String
 
         For Y = 0 To Me.MaxY
             For X = 0 To Me.MaxX
                 If Me.XYVisible(X, Y) = True Then
-                    Rstn += CStr(Me.XY(X, Y))
+                    Result += CStr(Me.XY(X, Y))
                 Else
-                    Rstn += CStr(Me.InvisibleChar)
+                    Result += CStr(Me.InvisibleChar)
                 End If
             Next X
-            Rstn += vbCrLf
+            Result += vbCrLf
         Next Y
 
-        Return Rstn
+        Return Result
     End Function
     ''' <summary>
     ''' Writes the cells in the given range to the console, placing each one at column X and row
