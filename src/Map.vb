@@ -216,10 +216,8 @@ Partial Public Class Map
         _XYVisible = CType(_MBackUp(3), Boolean(,)).Clone()
 
         _BckChar = CType(_MBackUp(4), Char)
-        ' The colour comes back boxed as ConsoleColor and is converted through Integer before
-        ' the cast back to the enum.
-        _BckColor = CType(CInt(_MBackUp(5)), ConsoleColor)
-        _BckBackColor = CType(CInt(_MBackUp(6)), ConsoleColor)
+        _BckColor = CType(_MBackUp(5), ConsoleColor)
+        _BckBackColor = CType(_MBackUp(6), ConsoleColor)
 
         _InvisibleChar = CType(_MBackUp(7), Char)
         _XYLight = CType(_MBackUp(8), LightIntensity(,)).Clone()
