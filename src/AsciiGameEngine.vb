@@ -252,14 +252,14 @@ Public Class Timer
     Public Event Tick()
     Public Sub New(ByVal Miliseconds As Long)
         mils = Miliseconds
-        ' A due time of -1 keeps the timer from firing until Start is called.
-        Th = New Threading.Timer(Tcb, Nothing, -1, Miliseconds)
+        ' An infinite due time keeps the timer from firing until Start is called.
+        Th = New Threading.Timer(Tcb, Nothing, Timeout.Infinite, Miliseconds)
     End Sub
     Public Sub Start()
         Th.Change(mils, mils)
     End Sub
     Public Sub Pause()
-        Th.Change(-1, -1)
+        Th.Change(Timeout.Infinite, Timeout.Infinite)
     End Sub
     ''' <summary>
     ''' M becomes both the delay to the next Tick and the period, and Start reuses it later.
